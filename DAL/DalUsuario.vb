@@ -40,7 +40,8 @@ Public Class DalUsuario
     ''' Créditos comprados em pedidos pagos de serviços de crédito, e-mails enviados e a diferença.
     ''' </summary>
     Public Function SaldoPorUsuario(pCodUsuario As Integer) As procSaldoPorUsuarioResult
-        Dim intCreditos As Integer = New DalPedido().PedidosPagos(pCodUsuario).SelectMany(Function(o) o.PedidoItens).Where(Function(i) i.Servico.CodTipoServico = EnumTipoServico.CreditoEmail).Sum(Function(i) i.Servico.QtdEmails)
+        Dim pedidosPagos = New DalPedido().PedidosPagos(pCodUsuario)
+        Dim intCreditos As Integer = Contexto.Set(Of PedidoIten)().Where(Function(i) pedidosPagos.Any(Function(p) p.CodPedido = i.CodPedido) AndAlso i.Servico.CodTipoServico = EnumTipoServico.CreditoEmail).Sum(Function(i) i.Servico.QtdEmails)
         Dim intEnviados As Integer = ObterTodosEmailsEnviados(pCodUsuario).Count
         Return New procSaldoPorUsuarioResult With {.QtdCreditos = intCreditos, .QtdEnviados = intEnviados, .Saldo = intCreditos - intEnviados}
     End Function

@@ -23,8 +23,8 @@ Public Class BllEmail : Inherits BllGenerics(Of EvimailContext.Email)
                 If objEmail.EmailConteudo Is Nothing Then
                     txtCorpo = "-"
                 Else
-                    If Not ((Not objEmail.EmailConteudo.ConteudoHtml Is Nothing) AndAlso (objEmail.EmailConteudo.ConteudoHtml <> String.Empty)) Then
-                        txtCorpo = objEmail.EmailConteudo.ConteudoTexto
+                    If (Not objEmail.EmailConteudo.ConteudoHtml Is Nothing) AndAlso (objEmail.EmailConteudo.ConteudoHtml <> String.Empty) Then
+                        txtCorpo = objEmail.EmailConteudo.ConteudoHtml
                     Else
                         If Not objEmail.EmailConteudo.ConteudoTexto Is Nothing AndAlso (objEmail.EmailConteudo.ConteudoTexto <> String.Empty) Then
                             txtCorpo = objEmail.EmailConteudo.ConteudoTexto
