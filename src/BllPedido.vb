@@ -47,6 +47,24 @@ Public Class BllPedido : Inherits BllGenerics(Of VOL.EvimailContext.Pedido)
     End Function
 
     Private Sub EnviaConfirmacaoPedido(pPedido As VOL.EvimailContext.Pedido)
+        Try
+            Dim objUsuario As VOL.EvimailContext.Usuario = (New BllUsuario()).BuscarPorIdentificador(pPedido.CodUsuario)
+            Dim objEmail As New VOL.Email
+
+            objEmail.From = VOL.Config.EmailFrom
+            objEmail.FromName = VOL.Config.NomeFrom
+            objEmail.ReplyTo = VOL.Config.EmailFrom
+            objEmail.To.Add(objUsuario.UsuarioEmails.First(Function(obj) obj.IndTitular).EnderecoEmail)
+            objEmail.Body = "Seu pedido " & pPedido.CodPedido & " foi registrado."
+            objEmail.Subject = "Confirmação do pedido " & pPedido.CodPedido
+            objEmail.IsHtml = True
+            objEmail.SMTPServer = VOL.Config.SMTPServer
+            If Not objEmail.SendMail() Then
+                objLog.Error("EnviaConfirmacaoPedido (BllPedido): e-mail do pedido " & pPedido.CodPedido & " não enviado")
+            End If
+        Catch ex As Exception
+            objLog.Error("EnviaConfirmacaoPedido (BllPedido): " & ex.Message)
+        End Try
     End Sub
 
 
