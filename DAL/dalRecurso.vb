@@ -5,9 +5,8 @@ Public Class dalRecurso
     ''' Recursos com permissão para o usuário do back office com esse login.
     ''' </summary>
     Public Function ListarRecursos(pIdentificacao As String) As List(Of Manutencao)
-        Dim oUsuario = Contexto.Set(Of UsuarioManutencao)().FirstOrDefault(Function(o) o.Identificacao = pIdentificacao)
-        Dim intCodUsuario As Integer = If(oUsuario Is Nothing, 0, oUsuario.CodUsuarioManutencao)
-        Return Tabela.Where(Function(m) Contexto.Set(Of Permissao)().Any(Function(p) p.CodManutencao = m.CodManutencao AndAlso p.CodUsuarioManutencao = intCodUsuario)).ToList()
+        Dim usuarios = Contexto.Set(Of UsuarioManutencao)().Where(Function(u) u.Identificacao = pIdentificacao)
+        Return Tabela.Where(Function(m) Contexto.Set(Of Permissao)().Any(Function(p) p.CodManutencao = m.CodManutencao AndAlso usuarios.Any(Function(u) u.CodUsuarioManutencao = p.CodUsuarioManutencao))).ToList()
     End Function
 
     Public Function ListarRecursosDisponiveis(pCodUsuario As Integer) As List(Of Manutencao)
