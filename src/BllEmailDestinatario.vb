@@ -29,7 +29,7 @@ Public Class BllEmailDestinatario : Inherits BllGenerics(Of EvimailContext.Email
                     ' the read dates keep the first read.
                     .indRecebimento = True
                     'Verifica se houve leitura
-                    If Not .IndLeituraConteudo.HasValue OrElse Not .IndLeituraConteudo Then
+                    If pIndicadorLeituraConteudo AndAlso (Not .IndLeituraConteudo.HasValue OrElse Not .IndLeituraConteudo) Then
                         'Se não houve, adiciona o dia da primeira leitura
                         .DataLeituraConteudo = dt
                     End If

@@ -330,16 +330,16 @@ Public Class BllUsuario
                                 Optional ByRef pRegistros As Integer = 0) As List(Of VOL.EvimailContext.procBuscarEmailResult)
         Dim objDAL As New DAL.DalUsuario
         Dim codUsu As Integer = pCodUsuario
-        Dim blnEnviado As Boolean? = IIf(pDirecao = VOL.Enumeracao.EnumDirecaoEmail.EnviadoEEncaminhado, True, Nothing)
-        Dim blnRecebido As Boolean? = IIf(pDirecao = VOL.Enumeracao.EnumDirecaoEmail.Encaminhado, True, Nothing)
+        Dim blnEnviado As Boolean? = IIf(pDirecao.GetValueOrDefault = VOL.Enumeracao.EnumDirecaoEmail.EnviadoEEncaminhado, True, Nothing)
+        Dim blnRecebido As Boolean? = IIf(pDirecao.GetValueOrDefault = VOL.Enumeracao.EnumDirecaoEmail.Encaminhado, True, Nothing)
         Dim strRemetente As String = IIf(String.IsNullOrEmpty(pRemetente), Nothing, pRemetente)
         Dim strDestinatario As String = IIf(String.IsNullOrEmpty(pDestinatario), Nothing, pDestinatario)
         Dim strAssunto As String = IIf(String.IsNullOrEmpty(pAssunto), Nothing, pAssunto)
-        Dim blnComAnexo As Boolean? = IIf(pAnexos = VOL.Enumeracao.EnumStatusAnexoEmail.ComAnexo, True, Nothing)
-        Dim blnSemAnexo As Boolean? = IIf(pAnexos = VOL.Enumeracao.EnumStatusAnexoEmail.SemAnexo, True, Nothing)
-        Dim blnStatusEnviado As Boolean? = IIf(pStatusEmail = VOL.Enumeracao.EnumStatusEmail.Enviado, True, Nothing)
-        Dim blnErro As Boolean? = IIf(pStatusEmail = VOL.Enumeracao.EnumStatusEmail.Erro OrElse pStatusEmail = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
-        Dim blnRecebendo As Boolean? = IIf(pStatusEmail = VOL.Enumeracao.EnumStatusEmail.Recebendo OrElse pStatusEmail = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
+        Dim blnComAnexo As Boolean? = IIf(pAnexos.GetValueOrDefault = VOL.Enumeracao.EnumStatusAnexoEmail.ComAnexo, True, Nothing)
+        Dim blnSemAnexo As Boolean? = IIf(pAnexos.GetValueOrDefault = VOL.Enumeracao.EnumStatusAnexoEmail.SemAnexo, True, Nothing)
+        Dim blnStatusEnviado As Boolean? = IIf(pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.Enviado, True, Nothing)
+        Dim blnErro As Boolean? = IIf(pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.Erro OrElse pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
+        Dim blnRecebendo As Boolean? = IIf(pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.Recebendo OrElse pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
 
         Return objDAL.BuscarEmail(codUsu, blnEnviado, blnRecebido, strRemetente, strDestinatario, strAssunto, blnComAnexo, blnSemAnexo, blnStatusEnviado, blnErro, blnRecebendo, pDataInicial, pDataFinal, pPaginaAtual, pTamanhoPagina, pRegistros).ToList
     End Function

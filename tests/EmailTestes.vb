@@ -84,13 +84,13 @@ Public Class EmailTestes
     End Sub
 
     ''' <summary>
-    ''' Os assuntos achados pelo BuscarEmail, do mais novo ao mais antigo; 0 não filtra.
+    ''' Os assuntos achados pelo BuscarEmail, do mais novo ao mais antigo; Nothing não filtra.
     ''' </summary>
-    Private Function Buscar(pCodUsuario As Integer, Optional pDirecao As Integer = 0, Optional pRemetente As String = Nothing, Optional pDestinatario As String = Nothing,
-                            Optional pAssunto As String = Nothing, Optional pAnexos As Integer = 0, Optional pStatus As Integer = 0, Optional pDataInicial As Date? = Nothing,
+    Private Function Buscar(pCodUsuario As Integer, Optional pDirecao As EnumDirecaoEmail? = Nothing, Optional pRemetente As String = Nothing, Optional pDestinatario As String = Nothing,
+                            Optional pAssunto As String = Nothing, Optional pAnexos As EnumStatusAnexoEmail? = Nothing, Optional pStatus As EnumStatusEmail? = Nothing, Optional pDataInicial As Date? = Nothing,
                             Optional pDataFinal As Date? = Nothing, Optional pPagina As Integer = 1, Optional ByRef pRegistros As Integer = 0) As String
-        Return String.Join(",", oBllUsuario.BuscarEmail(pCodUsuario, CType(pDirecao, EnumDirecaoEmail), pRemetente, pDestinatario, pAssunto, CType(pAnexos, EnumStatusAnexoEmail),
-                                                         CType(pStatus, EnumStatusEmail), pDataInicial, pDataFinal, pPagina, 3, pRegistros).Select(Function(o) o.Assunto))
+        Return String.Join(",", oBllUsuario.BuscarEmail(pCodUsuario, pDirecao, pRemetente, pDestinatario, pAssunto, pAnexos,
+                                                         pStatus, pDataInicial, pDataFinal, pPagina, 3, pRegistros).Select(Function(o) o.Assunto))
     End Function
 
     Private Function NovaCaixa() As Integer
