@@ -5,7 +5,8 @@ set -e
 cd "$(dirname "$0")"
 command -v pg_ctlcluster >/dev/null || { apt-get update && apt-get install -y postgresql; }
 read -r versao cluster _ estado _ < <(pg_lsclusters -h | head -1)
-[ "$estado" = online ] || pg_ctlcluster "$versao" "$cluster" start
+# A cluster that is down leaves no live socket lock: one left by a restored machine is stale.
+[ "$estado" = online ] || { rm -f /var/run/postgresql/.s.PGSQL.*.lock; pg_ctlcluster "$versao" "$cluster" start; }
 
 banco() {
     runuser -u postgres -- psql -q -c "ALTER USER postgres PASSWORD 'postgres'" \
