@@ -16,13 +16,13 @@ Public Class BllParametro
     ''' </summary>
     Public Function InserirParametro(oParametro As Parametro) As String
         Dim dalParametro As New DalParametro()
-        CType(dalParametro, Generics).Incluir(oParametro)
+        dalParametro.Incluir(oParametro)
         Return ""
     End Function
 
     Public Function AlterarParametro(oParametro As Parametro) As String
         Dim dalParametro As New DalParametro()
-        CType(dalParametro, Generics).Atualizar(oParametro)
+        dalParametro.Atualizar(oParametro)
         Return ""
     End Function
 

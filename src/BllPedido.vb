@@ -28,7 +28,7 @@ Public Class BllPedido : Inherits BllGenerics(Of VOL.EvimailContext.Pedido)
     Public Function AtualizarPedido(oPedido As VOL.EvimailContext.Pedido) As Boolean
         Dim oPedidoManutencao As New DAL.DalPedidoManutencao()
         Try
-            CType(oPedidoManutencao, DAL.Generics).Atualizar(oPedido)
+            oPedidoManutencao.Atualizar(oPedido)
             Return True
         Catch ex As Exception
             ' The error is neither logged nor rethrown; False is the only signal.

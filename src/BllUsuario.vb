@@ -329,7 +329,6 @@ Public Class BllUsuario
                                 pAnexos As VOL.Enumeracao.EnumStatusAnexoEmail?, pStatusEmail As VOL.Enumeracao.EnumStatusEmail?, pDataInicial As DateTime?, pDataFinal As DateTime?, pPaginaAtual As Integer, pTamanhoPagina As Integer, _
                                 Optional ByRef pRegistros As Integer = 0) As List(Of VOL.EvimailContext.procBuscarEmailResult)
         Dim objDAL As New DAL.DalUsuario
-        Dim codUsu As Integer = pCodUsuario
         Dim blnEnviado As Boolean? = IIf(pDirecao.GetValueOrDefault = VOL.Enumeracao.EnumDirecaoEmail.EnviadoEEncaminhado, True, Nothing)
         Dim blnRecebido As Boolean? = IIf(pDirecao.GetValueOrDefault = VOL.Enumeracao.EnumDirecaoEmail.Encaminhado, True, Nothing)
         Dim strRemetente As String = IIf(String.IsNullOrEmpty(pRemetente), Nothing, pRemetente)
@@ -341,7 +340,7 @@ Public Class BllUsuario
         Dim blnErro As Boolean? = IIf(pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.Erro OrElse pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
         Dim blnRecebendo As Boolean? = IIf(pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.Recebendo OrElse pStatusEmail.GetValueOrDefault = VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento, True, Nothing)
 
-        Return objDAL.BuscarEmail(codUsu, blnEnviado, blnRecebido, strRemetente, strDestinatario, strAssunto, blnComAnexo, blnSemAnexo, blnStatusEnviado, blnErro, blnRecebendo, pDataInicial, pDataFinal, pPaginaAtual, pTamanhoPagina, pRegistros).ToList
+        Return objDAL.BuscarEmail(pCodUsuario, blnEnviado, blnRecebido, strRemetente, strDestinatario, strAssunto, blnComAnexo, blnSemAnexo, blnStatusEnviado, blnErro, blnRecebendo, pDataInicial, pDataFinal, pPaginaAtual, pTamanhoPagina, pRegistros).ToList
     End Function
     Public Function BuscarEmailDestinatarioIndividual(pCodUsuario As Integer, pDirecao As Integer, pRemetente As String, pDestinatario As String, pAssunto As String, _
                                 pAnexos As Integer, pStatusEmail As Integer, pDataInicial As DateTime?, pDataFinal As DateTime?, pPaginaAtual As Integer, pTamanhoPagina As Integer, _
