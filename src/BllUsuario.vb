@@ -5,7 +5,7 @@ Imports VOL.EvimailContext
 Public Class BllUsuario
     Inherits BllGenerics(Of Usuario)
 
-#Region "Metodos Sequer."
+#Region "Metodos sem regra de negocio"
     Public Function BuscarPorIdentificador(pCodUsuario As Integer) As Usuario
         Dim objDalUsuario As New DalUsuario
         Return objDalUsuario.BuscarPorIdentificador(pCodUsuario)
@@ -351,7 +351,7 @@ Public Class BllUsuario
             Dim indComAnexoAux As Boolean? = Nothing
             Dim indSemAnexoAux As Boolean? = Nothing
             Dim indEnviandoAux As Boolean? = Nothing
-            Dim indEnviadoAux2 As Boolean? = Nothing
+            Dim indStatusEnviadoAux As Boolean? = Nothing
             Dim indErroAux As Boolean? = Nothing
             Dim indRecebendoAux As Boolean? = Nothing
 
@@ -384,7 +384,7 @@ Public Class BllUsuario
                     indEnviandoAux = True
 
                 Case 2
-                    indEnviadoAux2 = True
+                    indStatusEnviadoAux = True
 
                 Case 3, 5
                     indErroAux = True
@@ -395,7 +395,7 @@ Public Class BllUsuario
             End Select
 
             Dim objDAL As New DAL.DalUsuario
-            Return objDAL.BuscarEmailDestinatarioIndividual(pCodUsuario, indEnviadoAux, indRecebidoAux, If(Not String.IsNullOrEmpty(pRemetente), pRemetente, ""), If(Not String.IsNullOrEmpty(pDestinatario), pDestinatario, ""), If(Not String.IsNullOrEmpty(pAssunto), pAssunto, ""), indSemAnexoAux, indComAnexoAux, indEnviadoAux2, indEnviandoAux, indErroAux, indRecebendoAux, pDataInicial, pDataFinal, pPaginaAtual, pTamanhoPagina, pRegistros).ToList()
+            Return objDAL.BuscarEmailDestinatarioIndividual(pCodUsuario, indEnviadoAux, indRecebidoAux, If(Not String.IsNullOrEmpty(pRemetente), pRemetente, ""), If(Not String.IsNullOrEmpty(pDestinatario), pDestinatario, ""), If(Not String.IsNullOrEmpty(pAssunto), pAssunto, ""), indSemAnexoAux, indComAnexoAux, indStatusEnviadoAux, indEnviandoAux, indErroAux, indRecebendoAux, pDataInicial, pDataFinal, pPaginaAtual, pTamanhoPagina, pRegistros).ToList()
         Catch ex As Exception
             objLog.Error("BuscarEmailDestinatarioIndividual (BllUsuario): " & ex.Message)
         End Try

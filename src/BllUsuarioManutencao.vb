@@ -83,10 +83,10 @@ Public Class BllUsuarioManutencao
 
     End Function
 
-    Public Function AlterarSenha(ByVal EmailUsario As String, ByVal NovaSenha As String) As Boolean
+    Public Function AlterarSenha(ByVal EmailUsuario As String, ByVal NovaSenha As String) As Boolean
         Dim dal As New DalUsuarioManutencao
 
-        Return dal.AlterarSenha(EmailUsario, NovaSenha)
+        Return dal.AlterarSenha(EmailUsuario, NovaSenha)
     End Function
 
     Public Function ObterDadosPorEmail(ByVal email As String) As VOL.EvimailContext.UsuarioManutencao
