@@ -360,36 +360,36 @@ Public Class BllUsuario
                     indEnviadoAux = True
                     indRecebidoAux = True
 
-                Case 1
+                Case VOL.Enumeracao.EnumDirecaoEmail.EnviadoEEncaminhado
                     indEnviadoAux = True
                     indRecebidoAux = False
 
-                Case 2
+                Case VOL.Enumeracao.EnumDirecaoEmail.Encaminhado
                     indEnviadoAux = False
                     indRecebidoAux = True
 
             End Select
 
             Select Case pAnexos
-                Case 1
+                Case VOL.Enumeracao.EnumStatusAnexoEmail.ComAnexo
                     indComAnexoAux = True
 
-                Case 2
+                Case VOL.Enumeracao.EnumStatusAnexoEmail.SemAnexo
                     indSemAnexoAux = True
 
             End Select
 
             Select Case pStatusEmail
-                Case 1
+                Case VOL.Enumeracao.EnumStatusEmail.Enviando
                     indEnviandoAux = True
 
-                Case 2
+                Case VOL.Enumeracao.EnumStatusEmail.Enviado
                     indStatusEnviadoAux = True
 
-                Case 3, 5
+                Case VOL.Enumeracao.EnumStatusEmail.Erro, VOL.Enumeracao.EnumStatusEmail.ErroEnderecamento
                     indErroAux = True
 
-                Case 4
+                Case VOL.Enumeracao.EnumStatusEmail.Recebendo
                     indRecebendoAux = True
 
             End Select
