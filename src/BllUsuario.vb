@@ -506,7 +506,7 @@ Public Class BllUsuario
             Return SubmitChanges()
 
         Catch ex As Exception
-            objLog.Error("BllUsuario - InvalidarEmailAdicional: " & ex.Message)
+            objLog.Error("BllUsuario - RemoverEmailAdicional: " & ex.Message)
         End Try
 
         Return False

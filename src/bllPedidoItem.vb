@@ -21,7 +21,7 @@ Partial Public Class bllPedidoItem
 				Return SubmitChanges()
 			End If
 		Catch ex As Exception
-			objLog.Error("CancelarRenovacao (BllUsuario): " & ex.Message())
+			objLog.Error("CancelarRenovacao (bllPedidoItem): " & ex.Message())
 		End Try
 		' Reached when no item matches the code or an exception was logged.
 		Return False
